@@ -29,6 +29,7 @@ Partial Class frmMain
         Me.cmbBaud = New System.Windows.Forms.ComboBox()
         Me.btnConnect = New System.Windows.Forms.Button()
         Me.btnDisconnect = New System.Windows.Forms.Button()
+        Me.btnCancel = New System.Windows.Forms.Button()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
         Me.rtbReceived = New System.Windows.Forms.RichTextBox()
         Me.SerialPort1 = New System.IO.Ports.SerialPort(Me.components)
@@ -87,6 +88,15 @@ Partial Class frmMain
         Me.btnDisconnect.Text = "Disconnect"
         Me.btnDisconnect.UseVisualStyleBackColor = True
         '
+        'btnCancel
+        '
+        Me.btnCancel.Location = New System.Drawing.Point(374, 79)
+        Me.btnCancel.Name = "btnCancel"
+        Me.btnCancel.Size = New System.Drawing.Size(75, 23)
+        Me.btnCancel.TabIndex = 6
+        Me.btnCancel.Text = "Cancel"
+        Me.btnCancel.UseVisualStyleBackColor = True
+        '
         'GroupBox2
         '
         Me.GroupBox2.Controls.Add(Me.rtbReceived)
@@ -117,6 +127,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.cmbPort)
         Me.Controls.Add(Me.btnConnect)
         Me.Controls.Add(Me.btnDisconnect)
+        Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.cmbBaud)
         Me.Controls.Add(Me.Label2)
         Me.Name = "frmMain"
@@ -133,6 +144,7 @@ Partial Class frmMain
     Friend WithEvents cmbBaud As System.Windows.Forms.ComboBox
     Friend WithEvents btnConnect As System.Windows.Forms.Button
     Friend WithEvents btnDisconnect As System.Windows.Forms.Button
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
     Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents rtbReceived As System.Windows.Forms.RichTextBox
     Friend WithEvents SerialPort1 As System.IO.Ports.SerialPort

@@ -326,7 +326,7 @@ Public Class frmMain
         End If
     End Sub
 
-    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         SerialPort1.Close()
         btnConnect.Enabled = True
         btnDisconnect.Enabled = False
