@@ -20,20 +20,25 @@ Public Class frmMain
         For i = 0 To UBound(myPort)
             cmbPort.Items.Add(myPort(i))
         Next
-        cmbPort.Text = cmbPort.Items.Item(0)
+        If cmbPort.Items.Count > 0 Then cmbPort.Text = cmbPort.Items.Item(0)
         cmbBaud.Text = cmbBaud.Items.Item(0)
         btnDisconnect.Enabled = False
     End Sub
 
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
 
-        SerialPort1.PortName = cmbPort.Text
-        SerialPort1.BaudRate = cmbBaud.Text
-        ' The 8-N-1 framing and the baud rate must match the timing device's output.
-        SerialPort1.Parity = Parity.None
-        SerialPort1.StopBits = StopBits.One
-        SerialPort1.DataBits = 8
-        SerialPort1.Open()
+        Try
+            SerialPort1.PortName = cmbPort.Text
+            SerialPort1.BaudRate = cmbBaud.Text
+            ' The 8-N-1 framing and the baud rate must match the timing device's output.
+            SerialPort1.Parity = Parity.None
+            SerialPort1.StopBits = StopBits.One
+            SerialPort1.DataBits = 8
+            SerialPort1.Open()
+        Catch ex As Exception
+            MessageBox.Show("Cannot open port: " & ex.Message)
+            Exit Sub
+        End Try
         ' Only one of Connect and Disconnect is enabled at a time, so the port is not opened
         ' twice.
         btnConnect.Enabled = False
@@ -147,12 +152,14 @@ Public Class frmMain
             Dim dateString As String = CStr(cmd.ExecuteScalar())
             EventDay = DateTime.Parse(dateString)
             ' Reformatted as yyyy-MM-dd so that the string matches what later queries compare
-            ' against t_EventDate and rt_EventDate. If a MySqlException is caught, the function
+            ' against t_EventDate and rt_EventDate. If an exception is caught, the function
             ' returns Nothing.
             GetEventDate = EventDay.ToString("yyyy-MM-dd")
             conn.Close()
         Catch ex As MySqlException
             MessageBox.Show("Cannot connect to database: " & ex.Message)
+        Catch ex As ArgumentNullException
+            MessageBox.Show("No event date in EventDetails: " & ex.Message)
         Finally
             conn.Dispose()
         End Try

@@ -48,6 +48,28 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ConnectToAPortThatIsNotThereShowsAMessageAndLeavesThePortClosed()
+        Using form As frmMain = ShowForm(), answer As New Windows.Forms.Timer With {.Interval = 100}
+            Dim shown As Boolean = False
+            AddHandler answer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot form).ToArray()
+                                            shown = True
+                                            box.Close()
+                                        Next
+                                    End Sub
+            answer.Start()
+            form.cmbPort.Text = "/dev/ttyUSB9"
+            ' Cancel, in another test, may have left a quit message that would close the box at once.
+            Application.DoEvents()
+            form.btnConnect.PerformClick()
+            Assert.True(shown)
+            Assert.False(form.SerialPort1.IsOpen)
+            Assert.True(form.btnConnect.Enabled)
+            Assert.False(form.btnDisconnect.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChoosingPortAndBaudWhileClosedSetsThem()
         Using form As frmMain = ShowForm()
             Dim other As Integer = If(form.cmbPort.SelectedIndex = 0, 1, 0)
